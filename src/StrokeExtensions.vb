@@ -101,13 +101,13 @@ Module StrokeExtensions
             Return False '20150927 c Shape
         End If
 
-        ' N recorded points give N-2 angles, from pairs 0-1 through (N-3)-(N-2); with exactly
-        ' two recorded points the array is empty, the deviation below is 0, and the stroke
+        ' N recorded points give N-1 angles, from pairs 0-1 through (N-2)-(N-1); with exactly
+        ' two recorded points the single angle gives a deviation of 0 below, and the stroke
         ' passes for any non-negative threshold.
-        Dim angles() As Double = New Double(interestedPoints.Count - 3) {}
+        Dim angles() As Double = New Double(interestedPoints.Count - 2) {}
         Dim new_angles() As Double
 
-        For idx As Int32 = 0 To interestedPoints.Count - 3
+        For idx As Int32 = 0 To interestedPoints.Count - 2
             ' Direction from recorded point idx to idx+1, in degrees within (-180, 180].
             angles(idx) = interestedPoints(idx + 1).Angle_Deg(interestedPoints(idx))
 
