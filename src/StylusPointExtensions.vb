@@ -90,9 +90,9 @@ Friend Module StylusPointExtensions
         ' screen, and a large negative one otherwise, including coincident points.
         If pt2.X = pt1.X Then
             If pt2.Y > pt1.Y Then
-                Return 214748364.7
+                Return Integer.MaxValue / 10
             Else
-                Return -214748364.8
+                Return Integer.MinValue / 10
             End If
         Else
             Return (pt2.Y - pt1.Y) / (pt2.X - pt1.X)

@@ -12,11 +12,11 @@ Namespace SeldaroMath
     Class Common
         Friend Shared Function RadToDeg(ByVal r As Double) As Double
             ' Multiplies by 180/π, so π/2 gives 90; DegToRad below applies the reciprocal.
-            Return (r * 57.29577951308232)
+            Return (r * (180 / Math.PI))
         End Function
 
         Friend Shared Function DegToRad(ByVal d As Double) As Double
-            Return (d * 0.017453292519943295)
+            Return (d * (Math.PI / 180))
         End Function
 
         Friend Shared Function SafeDivide(ByVal dbl1 As Double, ByVal dbl2 As Double) As Double
