@@ -23,9 +23,8 @@ Friend Module StylusPointExtensions
         'x variation is small...should be vertical line
         If Math.Abs(pt2.X - pt1.X) <= 3 Then Return -1
 
-        Dim dblGradient, dblAngle As Double
+        Dim dblAngle As Double
 
-        dblGradient = (pt2.Y - pt1.Y) / (pt2.X - pt1.X)
         dblAngle = Math.Atan2(pt2.Y - pt1.Y, pt2.X - pt1.X)
         dblAngle = RadToDeg(dblAngle)
 
@@ -51,9 +50,8 @@ Friend Module StylusPointExtensions
         'y variation is small... should be horizontal line
         If Math.Abs(pt2.Y - pt1.Y) <= 3 Then Return -1
 
-        Dim dblGradient, dblAngle As Double
+        Dim dblAngle As Double
 
-        dblGradient = (pt2.Y - pt1.Y) / (pt2.X - pt1.X)
         dblAngle = Math.Atan2(pt2.Y - pt1.Y, pt2.X - pt1.X)
         dblAngle = RadToDeg(dblAngle)
 

@@ -94,7 +94,7 @@ Namespace SeldaroMath
             If pt1.X = pt2.X Then
                 Return (pt2.Y + pt1.Y) / 2 ' return average
             Else
-                Return (CDbl(pt2.Y - pt1.Y) / (pt2.X - pt1.X)) * (x - pt1.X) + pt1.Y
+                Return ((pt2.Y - pt1.Y) / (pt2.X - pt1.X)) * (x - pt1.X) + pt1.Y
             End If
         End Function
 
