@@ -19,13 +19,13 @@ Namespace SeldaroMath
             Return (d * (Math.PI / 180))
         End Function
 
-        Friend Shared Function SafeDivide(ByVal dbl1 As Double, ByVal dbl2 As Double) As Double
+        Friend Shared Function SafeDivide(ByVal dblNumerator As Double, ByVal dblDenominator As Double) As Double
             ' A zero divisor yields 0 rather than infinity or NaN, so an empty array averages
             ' to 0; a zero numerator reaches the same result without dividing.
-            If dbl1 = 0 Or dbl2 = 0 Then
+            If dblNumerator = 0 Or dblDenominator = 0 Then
                 Return 0
             Else
-                Return dbl1 / dbl2
+                Return dblNumerator / dblDenominator
             End If
         End Function
 
@@ -67,10 +67,10 @@ Namespace SeldaroMath
 
             ' Copies indices 1 to Length-2 of the sorted data, dropping exactly one lowest and
             ' one highest value; 12 values give 10.
-            Dim old_data() As Double = New Double(data.Length - 3) {}
-            Array.Copy(data, 1, old_data, 0, data.Length - 2)
+            Dim trimmedData() As Double = New Double(data.Length - 3) {}
+            Array.Copy(data, 1, trimmedData, 0, data.Length - 2)
 
-            Return old_data
+            Return trimmedData
         End Function
 
         Friend Shared Function GetValueInRange(ByVal minValue As Double, ByVal value As Double, ByVal maxValue As Double) As Double
